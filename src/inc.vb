@@ -178,8 +178,8 @@ Public Class write
         If CDbl(Me.txtb.Text) = 1 Then content = "<b>" & content & "</b>"
         If CDbl(Me.txti.Text) = 1 Then content = "<i>" & content & "</i>"
         If CInt(txtu.Text) = 1 Then content = "<u>" & content & "</u>"
-        If CInt(txtc.Text) = 1 Then content = "<p align=&#39;center&#39;>" & content & "</p>"
-        content = "<font color=&#39;" & AttributeEncode(dcolor.Value) & "&#39; size=&#39;" & Me.dsize.SelectedValue & "&#39; face=&#39;" & Me.dfont.SelectedValue & "&#39;>" & content & "</font>"
+        If CInt(txtc.Text) = 1 Then content = "<p align='center'>" & content & "</p>"
+        content = "<font color='" & AttributeEncode(dcolor.Value) & "' size='" & Me.dsize.SelectedValue & "' face='" & Me.dfont.SelectedValue & "'>" & content & "</font>"
         Return content
     End Function
     Private Sub btnsubmit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnsubmit.Click
@@ -188,6 +188,26 @@ Public Class write
             Dim trans As String = "insert into word ([name],[title],[img],[message],[date]) values(?,?,?,?,?)"
             AddNewWord(trans, Trim(txtname.Text), Trim(txttitle.Text), "userface/z" & curFace.SelectedValue & ".gif", MyTrim(content.Text), CStr(Now))
         End If
+    End Sub
+End Class
+
+Public Class index
+    Inherits System.Web.UI.Page
+
+    Protected WithEvents words As System.Web.UI.WebControls.GridView
+
+    '列出留言,最新的在前
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim oDBC, oCmd
+        oDBC = New OleDb.OleDbConnection("PROVIDER=Microsoft.Jet.OLEDB.4.0;DATA Source=" & Server.MapPath("") & "\db\#message.mdb") '建立连接
+        oCmd = New OleDb.OleDbCommand("select [img],[name],[title],[message],[date] from word order by id desc", oDBC)
+        Try
+            oDBC.Open() '打开连接
+            words.DataSource = oCmd.ExecuteReader()
+            words.DataBind()
+        Finally
+            oDBC.Close() '关闭连接
+        End Try
     End Sub
 End Class
 #End Region

@@ -1,0 +1,1 @@
+CREATE TABLE word (id INTEGER PRIMARY KEY AUTOINCREMENT, name TEXT, title TEXT, img TEXT, message TEXT, date TEXT);
