@@ -210,6 +210,16 @@ Public Class index
         End Try
     End Sub
 End Class
+
+Public Class validatenum
+    Inherits System.Web.UI.Page
+
+    '输出4位验证码图片
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim v As New Validate.CreatValidateNumber
+        v.CreatevalidateGraphic(Me, v.b(4))
+    End Sub
+End Class
 #End Region
 
 '=========================================

@@ -50,4 +50,12 @@ Public Class SiteTests
         Assert.Contains("请填写姓名", answer.Content.ReadAsStringAsync().Result)
         Assert.DoesNotContain(key, GetPage("index.aspx"))
     End Sub
+
+    <Fact>
+    Public Sub VerificationCodeIsAJpeg()
+        Dim answer = Site.GetAsync("validatenum.aspx").Result
+        Assert.Equal("image/jpeg", answer.Content.Headers.ContentType.MediaType)
+        Dim body = answer.Content.ReadAsByteArrayAsync().Result
+        Assert.Equal(New Byte() {&HFF, &HD8}, body.Take(2))
+    End Sub
 End Class
