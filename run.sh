@@ -4,7 +4,7 @@
 set -e
 cd "$(dirname "$0")"
 PORT=${PORT:-8080}
-FCGI_PORT=${FCGI_PORT:-$((PORT + 1))}
+FCGI_PORT=$((PORT + 1))
 dotnet build src -nologo -v q
 [ -f "src/db/#message.mdb" ] || sqlite3 "src/db/#message.mdb" < src/db/word.sql
 tmp=$(mktemp -d)

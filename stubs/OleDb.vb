@@ -41,15 +41,10 @@ Namespace Global.System.Data.OleDb
             Sqlite = New Mono.Data.Sqlite.SqliteCommand(sql, connection.Sqlite)
         End Sub
 
-        Private Sub BindParameters()
-            Sqlite.Parameters.Clear()
+        Public Function ExecuteNonQuery() As Integer
             For Each p As OleDbParameter In Parameters
                 Sqlite.Parameters.Add(New Mono.Data.Sqlite.SqliteParameter() With {.Value = p.Value})
             Next
-        End Sub
-
-        Public Function ExecuteNonQuery() As Integer
-            BindParameters()
             Try
                 Return Sqlite.ExecuteNonQuery()
             Catch ex As Mono.Data.Sqlite.SqliteException
@@ -58,7 +53,6 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Function ExecuteReader() As IDataReader
-            BindParameters()
             Return Sqlite.ExecuteReader()
         End Function
     End Class
