@@ -36,11 +36,13 @@ Public Class Validate
                     Dim x2 As Integer = random.Next(image.Width)
                     Dim y1 As Integer = random.Next(image.Height)
                     Dim y2 As Integer = random.Next(image.Height)
-                    g.DrawLine(New Pen(Color.Silver), x1, y1, x2, y2)
+                    g.DrawLine(Pens.Silver, x1, y1, x2, y2)
                 Next
                 Dim font As New System.Drawing.Font("Arial", 12, (System.Drawing.FontStyle.Regular))
                 Dim brush As New System.Drawing.Drawing2D.LinearGradientBrush(New Rectangle(0, 0, image.Width, image.Height), Color.Blue, Color.DarkRed, 1.2F, True)
                 g.DrawString(validatenum, font, brush, 3, 2)
+                font.Dispose()
+                brush.Dispose()
                 '画图片的前景干扰点
                 For i As Integer = 0 To 24
                     Dim x As Integer = random.Next(image.Width)
@@ -48,7 +50,7 @@ Public Class Validate
                     image.SetPixel(x, y, Color.FromArgb(random.Next()))
                 Next
                 '画图片的边框线
-                g.DrawRectangle(New Pen(Color.Silver), 0, 0, image.Width - 1, image.Height - 1)
+                g.DrawRectangle(Pens.Silver, 0, 0, image.Width - 1, image.Height - 1)
                 '保存图片数据
                 Dim stream As New MemoryStream()
                 image.Save(stream, System.Drawing.Imaging.ImageFormat.Jpeg)
@@ -57,6 +59,7 @@ Public Class Validate
                 page.Response.ContentType = "image/jpeg"
                 page.Response.BinaryWrite(stream.ToArray())
             Catch ex As Exception
+                Throw
             Finally
                 g.Dispose()
                 image.Dispose()
@@ -136,10 +139,12 @@ Public Class write
         Me.content.Attributes.Add("onselect", "storeCaret(this)")
         Me.curFace.Attributes.Add("onchange", "changeFace(this.selectedIndex+1)")
         userFace.ImageUrl = "userface/z1.gif"
-        For i As Object = 1 To 66
-            Me.curFace.Items.Add("头像" & i)
-            Me.curFace.Items(i - 1).Value = Right(i, 2)
-        Next
+        If Not IsPostBack Then
+            For i As Object = 1 To 66
+                Me.curFace.Items.Add("头像" & i)
+                Me.curFace.Items(i - 1).Value = Right(i, 2)
+            Next
+        End If
     End Sub
     Function HTMLEncode(ByVal fString)
 
@@ -173,8 +178,7 @@ Public Class write
     End Function
     Private Function MyTrim(ByVal content As String) As String
         content = HTMLEncode(content)
-        content = Replace(content, "[emot", "<img src=image/img_bq/")
-        content = Replace(content, "]", ".gif>")
+        content = RegularExpressions.Regex.Replace(content, "\[emot(\d+)\]", "<img src=image/img_bq/$1.gif>")
         If CDbl(Me.txtb.Text) = 1 Then content = "<b>" & content & "</b>"
         If CDbl(Me.txti.Text) = 1 Then content = "<i>" & content & "</i>"
         If CInt(txtu.Text) = 1 Then content = "<u>" & content & "</u>"

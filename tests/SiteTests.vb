@@ -19,7 +19,7 @@ Public Class SiteTests
     ' Posts the write form as a browser does: its hidden fields sent back, bold, underline and centre on.
     Private Shared Function PostMessage(name As String, title As String) As HttpResponseMessage
         Dim fields As New Dictionary(Of String, String) From {
-            {"txtname", name}, {"txttitle", title}, {"curFace", "5"}, {"content", "a<b> c" & vbCrLf & "[emot3]"},
+            {"txtname", name}, {"txttitle", title}, {"curFace", "5"}, {"content", "a<b> c" & vbCrLf & "[emot3][emot4" & vbLf & "x]"},
             {"dfont", "Arial"}, {"dsize", "7"}, {"dcolor", "red"},
             {"txtb", "1"}, {"txti", "0"}, {"txtu", "1"}, {"txtc", "1"}, {"btnsubmit", "发表"}}
         Dim hidden = "<input type=""hidden"" name=""([^""]+)"" id=""[^""]+"" value=""([^""]*)"""
@@ -36,7 +36,7 @@ Public Class SiteTests
         Assert.Equal("index.aspx", answer.Headers.Location.OriginalString.TrimStart("/"c))
         Dim row = Regex.Match(GetPage("index.aspx"), "<tr>((?!<tr>).)*t&lt;" & key & ".*?</tr>",
                                                  RegexOptions.Singleline).Value
-        For Each part In {"小明", "userface/z5.gif", "a&lt;b&gt;&nbsp;c<BR>", "image/img_bq/3.gif",
+        For Each part In {"小明", "userface/z5.gif", "a&lt;b&gt;&nbsp;c<BR>", "image/img_bq/3.gif", "[emot4<BR> x]",
                           "<font color='red' size='7' face='Arial'><p align='center'><u><b>"}
             Assert.Contains(part, row)
         Next
