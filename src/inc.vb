@@ -6,24 +6,24 @@ Imports System.Drawing
 Public Class Validate
     Public Class CreatValidateNumber
 
-        Public Function b(ByVal length As Integer)
+        Public Function RandomValidateNumber(ByVal length As Integer)
             Dim i As Byte
-            Dim n, t As String
-            n = "0,1,2,3,4,5,6,7,8,9,a,b,c,d,e,f,g,h,i,j,k,l,m,n,o,p,q,r,s,t,u,w,x,y,z"
+            Dim chars, validatenum As String
+            chars = "0,1,2,3,4,5,6,7,8,9,a,b,c,d,e,f,g,h,i,j,k,l,m,n,o,p,q,r,s,t,u,w,x,y,z"
             Dim arrStr() As String
-            arrStr = Split(n, ",")
-            t = ""
+            arrStr = Split(chars, ",")
+            validatenum = ""
             Dim rng As New System.Security.Cryptography.RNGCryptoServiceProvider
             Dim buf(3) As Byte
             For i = 1 To length
                 rng.GetBytes(buf)
-                t = t & arrStr((BitConverter.ToInt32(buf, 0) And &H7FFFFFFF) Mod 35)
+                validatenum = validatenum & arrStr((BitConverter.ToInt32(buf, 0) And &H7FFFFFFF) Mod arrStr.Length)
             Next
-            Return t
+            Return validatenum
         End Function
 
         Sub CreatevalidateGraphic(ByVal page As System.Web.UI.Page, ByVal validatenum As String)
-            Dim image As New System.Drawing.Bitmap(CInt(Math.Ceiling((validatenum.Length * 12.5))), 22)
+            Dim image As New System.Drawing.Bitmap(CInt(Math.Ceiling(validatenum.Length * 12.5)), 22)
             Dim g As Graphics = Graphics.FromImage(image)
             Try
                 '生成随机生成器
@@ -38,7 +38,7 @@ Public Class Validate
                     Dim y2 As Integer = random.Next(image.Height)
                     g.DrawLine(Pens.Silver, x1, y1, x2, y2)
                 Next
-                Dim font As New System.Drawing.Font("Arial", 12, (System.Drawing.FontStyle.Regular))
+                Dim font As New System.Drawing.Font("Arial", 12, System.Drawing.FontStyle.Regular)
                 Dim brush As New System.Drawing.Drawing2D.LinearGradientBrush(New Rectangle(0, 0, image.Width, image.Height), Color.Blue, Color.DarkRed, 1.2F, True)
                 g.DrawString(validatenum, font, brush, 3, 2)
                 font.Dispose()
@@ -58,8 +58,6 @@ Public Class Validate
                 page.Response.Clear()
                 page.Response.ContentType = "image/jpeg"
                 page.Response.BinaryWrite(stream.ToArray())
-            Catch ex As Exception
-                Throw
             Finally
                 g.Dispose()
                 image.Dispose()
@@ -221,7 +219,7 @@ Public Class validatenum
     '输出4位验证码图片
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim v As New Validate.CreatValidateNumber
-        v.CreatevalidateGraphic(Me, v.b(4))
+        v.CreatevalidateGraphic(Me, v.RandomValidateNumber(4))
     End Sub
 End Class
 #End Region
