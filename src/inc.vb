@@ -138,12 +138,19 @@ Public Class write
         Me.curFace.Attributes.Add("onchange", "changeFace(this.selectedIndex+1)")
         userFace.ImageUrl = "userface/z1.gif"
         If Not IsPostBack Then
-            For i As Object = 1 To 66
+            For i As Integer = 1 To 66
                 Me.curFace.Items.Add("头像" & i)
                 Me.curFace.Items(i - 1).Value = Right(i, 2)
             Next
         End If
     End Sub
+    '=========================================
+    '函数名: HTMLEncode
+    '=========================================
+    '函数功能: HTML字符转换函数,处理用户输入的HTML字符串
+    '参数: fString 处理的字符串
+    '返回值: 返回处理过的字符串
+    '=========================================
     Function HTMLEncode(ByVal fString)
 
         If Not IsNothing(fString) Then
@@ -157,8 +164,6 @@ Public Class write
             fString = Replace(fString, Chr(10) & Chr(10), "</P><P> ")
             fString = Replace(fString, Chr(10), "<BR> ")
             HTMLEncode = fString
-        Else
-
         End If
 
     End Function
@@ -223,11 +228,3 @@ Public Class validatenum
     End Sub
 End Class
 #End Region
-
-'=========================================
-'函数名: HTMLEncode
-'=========================================
-'函数功能: HTML字符转换函数,处理用户输入的HTML字符串
-'参数: fString 处理的字符串
-'返回值: 返回处理过的字符串
-'=========================================
