@@ -179,7 +179,7 @@ Public Class write
         Next
         Return sb.ToString()
     End Function
-    Private Function MyTrim(ByVal content As String) As String
+    Private Function FormatMessage(ByVal content As String) As String
         content = HTMLEncode(content)
         content = RegularExpressions.Regex.Replace(content, "\[emot(\d+)\]", "<img src=image/img_bq/$1.gif>")
         If CDbl(Me.txtb.Text) = 1 Then content = "<b>" & content & "</b>"
@@ -192,8 +192,8 @@ Public Class write
     Private Sub btnsubmit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnsubmit.Click
 
         If Page.IsValid Then
-            Dim trans As String = "insert into word ([name],[title],[img],[message],[date]) values(?,?,?,?,?)"
-            AddNewWord(trans, Trim(txtname.Text), Trim(txttitle.Text), "userface/z" & curFace.SelectedValue & ".gif", MyTrim(content.Text), CStr(Now))
+            Dim sql As String = "insert into word ([name],[title],[img],[message],[date]) values(?,?,?,?,?)"
+            AddNewWord(sql, Trim(txtname.Text), Trim(txttitle.Text), "userface/z" & curFace.SelectedValue & ".gif", FormatMessage(content.Text), CStr(Now))
         End If
     End Sub
 End Class
